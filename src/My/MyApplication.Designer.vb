@@ -5,5 +5,8 @@ Option Explicit On
 Namespace My
     
     Partial Friend Class MyApplication
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.LeUpdate.Form1
+        End Sub
     End Class
 End Namespace
